@@ -191,7 +191,7 @@ Module Module1
         HaveFound = False
         myReader = File.OpenText(Exten)
         NextString = myReader.ReadLine
-        Do While myReader.Peek <> -1
+        Do While NextString IsNot Nothing
             Dim FindString As Integer = NextString.IndexOf(SearchStr, 0)
             If FindString > -1 Then
                 Try
@@ -240,7 +240,7 @@ Module Module1
             If HaveFound Then
                 Try
                     Dim writer As New System.IO.StreamWriter(Exten)
-                    writer.WriteLine(ExtraString)
+                    writer.Write(ExtraString)
                     writer.Close()
                     writer = Nothing
                 Catch ex As Exception

@@ -90,4 +90,19 @@ Public Class Module1Tests
         Assert.Equal(page, File.ReadAllText(Exten))
     End Sub
 
+    <Fact>
+    Public Sub UpdatesKeepTheLinesAroundTheTagBlock()
+        Exten = Path.Combine(NewSite(""), "page.html")
+        File.WriteAllText(Exten, "<html>" & vbLf & "<body>" & vbLf & "<news>" & vbLf & "old" & vbLf & "</news>" & vbLf & "<p>end</p>" & vbLf & "</html>" & vbLf)
+        SearchStr = "<news>" : NewStr = "new<br>" & vbCrLf
+        Dim counts As New List(Of Integer)
+        For run As Integer = 1 To 2
+            Assert.True(AddHTMLCode(Len(NewStr)))
+            Dim lines As String() = File.ReadAllLines(Exten)
+            Assert.Equal("</html>", lines(lines.Length - 1))
+            counts.Add(lines.Length)
+        Next
+        Assert.Equal(counts(0), counts(1))
+    End Sub
+
 End Class
