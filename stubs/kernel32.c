@@ -6,16 +6,20 @@
 #include <string.h>
 #include <strings.h>
 
+/* Narrows s..e to leave out surrounding spaces. */
+static void trim(const char **s, const char **e)
+{
+    while (*s < *e && isspace((unsigned char)**s)) (*s)++;
+    while (*e > *s && isspace((unsigned char)(*e)[-1])) (*e)--;
+}
+
 /* Whether s..e is name, case-insensitively, surrounding spaces ignored. */
 static int same(const char *s, const char *e, const char *name)
 {
-    size_t n;
-    while (s < e && isspace((unsigned char)*s)) s++;
-    while (e > s && isspace((unsigned char)e[-1])) e--;
-    while (isspace((unsigned char)*name)) name++;
-    n = strlen(name);
-    while (n && isspace((unsigned char)name[n - 1])) n--;
-    return (size_t)(e - s) == n && strncasecmp(s, name, n) == 0;
+    const char *ne = name + strlen(name);
+    trim(&s, &e);
+    trim(&name, &ne);
+    return e - s == ne - name && strncasecmp(s, name, e - s) == 0;
 }
 
 /* Reads the file ('\' taken as '/', into path) and finds the line of key in section (*line..*end)
@@ -61,8 +65,7 @@ int GetPrivateProfileStringA(const char *section, const char *key, const char *d
     const char *v = def ? def : "", *e = v + strlen(v);
     int n;
     if (line) { v = (char *)memchr(line, '=', end - line) + 1; e = end; }
-    while (v < e && isspace((unsigned char)*v)) v++;
-    while (e > v && isspace((unsigned char)e[-1])) e--;
+    trim(&v, &e);
     n = (int)(e - v) < size - 1 ? (int)(e - v) : size - 1;
     if (n < 0) n = 0;
     memcpy(buf, v, n);
