@@ -95,7 +95,7 @@ Module Module1
                         If xR.Name = "description" And Not gotDesc Then
                             xR.Read()
                             gotDesc = True
-                            AllItems = AllItems & "<h2><p align=" & Chr(34) & "center" & Chr(34) & ">" & xR.Value & "</p></h2>" & vbCrLf
+                            AllItems = AllItems & "<h2><p align=" & Chr(34) & "center" & Chr(34) & ">" & WebUtility.HtmlEncode(xR.Value) & "</p></h2>" & vbCrLf
                         End If
                     End If
                 End If
@@ -148,7 +148,7 @@ Module Module1
                         AllItems = AllItems & WebUtility.HtmlEncode(Title)
                     End If
                     If IncludeDate = True Then AllItems = AllItems & "&nbsp;&nbsp;&nbsp;&nbsp;&nbsp;" & WebUtility.HtmlEncode(DateStr)
-                    If IncludeDesc = True Then AllItems = AllItems & "<br>" & vbCrLf & txt
+                    If IncludeDesc = True Then AllItems = AllItems & "<br>" & vbCrLf & WebUtility.HtmlEncode(txt)
                     If ReadINI.sGetINI(iniPath, CStr(URLNumberOption), "ExtraLine", True) Then AllItems = AllItems & "<br>"
                     If IEOnly Then
                         If ReadINI.sGetINI(iniPath, CStr(URLNumberOption), "Bullets", True) Then

@@ -1,8 +1,8 @@
 Public Class Module1Tests
 
     Const TaggedPage As String = "<html>" & vbLf & "<news>" & vbLf & "old" & vbLf & "</news>" & vbLf & "<lastupdatetime>" & vbLf & "</lastupdatetime>" & vbLf & "</html>" & vbLf
-    Const Feed As String = "<?xml version=""1.0""?><rss version=""2.0""><channel><title>Test Channel</title><description>About</description>" &
-        "<item><title>First &amp; one</title><link>http://example.com/1</link><description>Desc one</description><pubDate>01 Jan 2026</pubDate></item>" &
+    Const Feed As String = "<?xml version=""1.0""?><rss version=""2.0""><channel><title>Test Channel</title><description>About &amp; us</description>" &
+        "<item><title>First &amp; one</title><link>http://example.com/1</link><description>Desc one &amp; more</description><pubDate>01 Jan 2026</pubDate></item>" &
         "<item><title>Second</title><link>ftp://example.com/2</link><description>Desc two</description><pubDate>02 Jan 2026</pubDate></item>" &
         "<item><title>Third</title><link>http://example.com/3</link><description>Desc three</description><pubDate>03 Jan 2026</pubDate></item>" &
         "</channel></rss>"
@@ -70,6 +70,8 @@ Public Class Module1Tests
             Assert.Contains(shown, full)
         Next
         Assert.DoesNotContain("Third", full)
+        Assert.Contains(">About &amp; us</p>", full)
+        Assert.Contains("Desc one &amp; more<br>", full)
     End Sub
 
     <Fact>
