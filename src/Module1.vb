@@ -57,7 +57,7 @@ Module Module1
                 tmpXGetAgain = ConvertXML(BASEURL)
                 GotIt = GotIt + 1
             Loop While tmpXGetAgain = "" And GotIt < 9
-            If tmpXGetAgain = "" Then tmpXGetAgain = "No Information"
+            If tmpXGetAgain = "" Then tmpXGetAgain = "No Information" & vbCrLf
             myResponse.Close()
             myRequest = Nothing
             myResponse = Nothing
@@ -169,7 +169,7 @@ Module Module1
             writer.Close()
         End Try
         If IEOnly Then AllItems = AllItems & "</ul>" & vbCrLf
-        If AddHeadders = True Then AllItems = AllItems & "</body></html>"
+        If AddHeadders = True Then AllItems = AllItems & "</body></html>" & vbCrLf
         xR.Close()
         xR = Nothing
         Return AllItems

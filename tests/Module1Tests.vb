@@ -72,6 +72,7 @@ Public Class Module1Tests
         Assert.DoesNotContain("Third", full)
         Assert.Contains(">About &amp; us</p>", full)
         Assert.Contains("Desc one &amp; more<br>", full)
+        Assert.EndsWith("</body></html>" & vbCrLf, full)
     End Sub
 
     <Fact>
@@ -81,7 +82,7 @@ Public Class Module1Tests
         Dim logged As Integer = If(File.Exists(log), File.ReadAllLines(log).Length, 0)
         BASEURL = New Uri(Path.Combine(dir, "missing.xml")).AbsoluteUri
         AddHeadders = False
-        Assert.Equal("No Information", GetWebText())
+        Assert.Equal("No Information" & vbCrLf, GetWebText())
         Assert.True(File.ReadAllLines(log).Length > logged)
 
         Dim page As String = "<html>" & vbLf & "<news>" & vbLf & "old" & vbLf & "</html>" & vbLf
