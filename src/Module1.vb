@@ -199,7 +199,7 @@ Module Module1
                     CheckLine = SearchStr.Insert(1, "/")
                     Do
                         FileText = myReader.ReadLine
-                        If myReader.Peek = -1 Then Return False
+                        If myReader.Peek = -1 Then myReader.Close() : Return False
                     Loop Until FileText = CheckLine
                     ExtraString = ExtraString + SearchStr & vbCrLf
                     NextString = NewStr
@@ -223,7 +223,7 @@ Module Module1
                 Try
                     Do
                         FileText = myReader.ReadLine
-                        If myReader.Peek = -1 Then Return False
+                        If myReader.Peek = -1 Then myReader.Close() : Return False
                     Loop Until FileText = "</lastupdatetime>"
                     ExtraString = ExtraString & "<lastupdatetime>" & vbCrLf & "<h4>Last Updated " & Now.ToString & " EST</h4>" & vbCrLf & "</lastupdatetime>" & vbCrLf
                     NextString = myReader.ReadLine
