@@ -77,7 +77,7 @@ Module Module1
         Dim txt, AllItems, DateStr, Link, Title As String
         Dim gotTitle, gotDesc, gotChannel As Boolean
 
-        Dim xR As New XmlTextReader(BASEURL)
+        Dim xR As New XmlTextReader(feedUrl)
         xR.DtdProcessing = DtdProcessing.Ignore
         InElement = False
         AllItems = ""
