@@ -35,7 +35,7 @@ Public Class Form1
             AddHeadders = ReadINI.sGetINI(iniPath, Section, "Headers", False)
             NewStr = GetWebText()
             For Each Pattern In New String() {"*.htm", "*.html"}
-                For Each Exten In Directory.GetFiles(SearchFolder, Pattern)
+                For Each HTMLFile In Directory.GetFiles(SearchFolder, Pattern)
                     AddHTMLCode(Len(NewStr))
                 Next
             Next

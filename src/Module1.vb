@@ -10,7 +10,7 @@ Module Module1
     Public RegisteredTo As String = "Jane Sample"
     Public AutoStartUpdate As Boolean
 
-    Public SearchFolder, SearchStr, NewStr, Exten As String
+    Public SearchFolder, SearchStr, NewStr, HTMLFile As String
     Public LinkCount As Integer
     Public UpdatingHTML As Boolean
     Public BASEURL As String = "http://www.microsite.reuters.com/rss/topNews"
@@ -189,7 +189,7 @@ Module Module1
         Dim myReader As StreamReader
         ExtraString = ""
         HaveFound = False
-        myReader = File.OpenText(Exten)
+        myReader = File.OpenText(HTMLFile)
         NextString = myReader.ReadLine
         Do While NextString IsNot Nothing
             Dim FindString As Integer = NextString.IndexOf(SearchStr, 0)
@@ -239,7 +239,7 @@ Module Module1
         If ExtraString <> "" Then
             If HaveFound Then
                 Try
-                    Dim writer As New System.IO.StreamWriter(Exten)
+                    Dim writer As New System.IO.StreamWriter(HTMLFile)
                     writer.Write(ExtraString)
                     writer.Close()
                     writer = Nothing

@@ -86,22 +86,22 @@ Public Class Module1Tests
         Assert.True(File.ReadAllLines(log).Length > logged)
 
         Dim page As String = "<html>" & vbLf & "<news>" & vbLf & "old" & vbLf & "</html>" & vbLf
-        Exten = Path.Combine(dir, "open.html")
-        File.WriteAllText(Exten, page)
+        HTMLFile = Path.Combine(dir, "open.html")
+        File.WriteAllText(HTMLFile, page)
         SearchStr = "<news>" : NewStr = "new<br>" & vbCrLf
         Assert.False(AddHTMLCode(Len(NewStr)))
-        Assert.Equal(page, File.ReadAllText(Exten))
+        Assert.Equal(page, File.ReadAllText(HTMLFile))
     End Sub
 
     <Fact>
     Public Sub UpdatesKeepTheLinesAroundTheTagBlock()
-        Exten = Path.Combine(NewSite(""), "page.html")
-        File.WriteAllText(Exten, "<html>" & vbLf & "<body>" & vbLf & "<news>" & vbLf & "old" & vbLf & "</news>" & vbLf & "<p>end</p>" & vbLf & "</html>" & vbLf)
+        HTMLFile = Path.Combine(NewSite(""), "page.html")
+        File.WriteAllText(HTMLFile, "<html>" & vbLf & "<body>" & vbLf & "<news>" & vbLf & "old" & vbLf & "</news>" & vbLf & "<p>end</p>" & vbLf & "</html>" & vbLf)
         SearchStr = "<news>" : NewStr = "new<br>" & vbCrLf
         Dim counts As New List(Of Integer)
         For run As Integer = 1 To 2
             Assert.True(AddHTMLCode(Len(NewStr)))
-            Dim lines As String() = File.ReadAllLines(Exten)
+            Dim lines As String() = File.ReadAllLines(HTMLFile)
             Assert.Equal("</html>", lines(lines.Length - 1))
             counts.Add(lines.Length)
         Next
